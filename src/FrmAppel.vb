@@ -113,6 +113,7 @@ Public Class FrmAppel
                     ' Deletes by Outlook id. ContactChanger tells the rest of the program that
                     ' contact data changed.
                     ModData.EffaceContact(OutlookEncours.IdOutlook)
+                    ModData.EnregistrerData()
                     ContactChanger = True
                     Me.Close()
                 End If

@@ -119,7 +119,8 @@ Public Class FrmEditPhoto
             End If
         End If
         If e.Y > TextAffiche.Top + TextAffiche.Height Then
-            If TexteTempo <> TextAffiche.Text And NewPhoto = False Then
+            ' As for a photo, an empty stored name means there is no record yet.
+            If (TexteTempo <> TextAffiche.Text Or ContactEnCours.NomAffiche = "") And NewPhoto = False Then
                 NewPhoto = True
             End If
 

@@ -63,6 +63,8 @@ Public Class FrmOutlook
 
     Private Sub FrmOutlook_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
 
+        ' A Graphics covers the form only as large as it was when taken: take it again.
+        wGraphics = CreateGraphics()
         If Orientation <> SE() Then
             Orientation = SE()
             Init()

@@ -11,7 +11,7 @@ Imports PhonePlus
 Module ModLastCall
 
 
-    Public LeLog As New Phone.CallLog
+    Public LeLog As New PhonePlus.Phone.CallLog
 
 
 
@@ -62,7 +62,7 @@ Module ModLastCall
         Dim I As Long
         Dim L As Integer = LeLog.Count
         If L > LaConfig.NbLastCall Then L = LaConfig.NbLastCall
-        ' ReDim with L gives indexes 0 to L, matching the loop below.
+        ' ReDim with L gives indexes 0 to L; the loop below fills 0 to L - 1.
         ReDim ContactLastCall(L)
         Dim ImageType As Bitmap
         Dim Gr As Graphics
@@ -91,7 +91,7 @@ Module ModLastCall
         Dim PosY As Integer = 0
         Dim Trouv As Boolean
 
-        For I = 0 To L
+        For I = 0 To L - 1
             Trouv = False
 
             ' Named entries are looked up as Outlook contacts. A match gets a photo and a

@@ -65,15 +65,24 @@ Module ModOutlook
     ''' string field is Nothing and IdOutlook is 0.
     ''' </summary>
     Public Function RetrouveContactOutlook(ByVal lid As Long) As ContactOutlook
+        ' Format with an empty pattern gives the plain number, so lid 1234 gives "[Oid] = 1234".
+        Return RetrouveContactOutlookFiltre("[Oid] = " & Format(lid, ""))
+    End Function
+
+    ''' <summary>
+    ''' The same lookup by FileAs, e.g. a name read from the call log.
+    ''' </summary>
+    Public Function RetrouveContactOutlookByFileName(ByVal Nom As String) As ContactOutlook
+        Return RetrouveContactOutlookFiltre("[FileAs] = " & ControlChars.Quote & Nom & ControlChars.Quote)
+    End Function
+
+    Private Function RetrouveContactOutlookFiltre(ByVal sFiltre As String) As ContactOutlook
         Dim OlApp As New Application
         Dim Contact As Contact
         Dim LesContacts As ItemCollection
         Dim Oid As ModOutlook.ContactOutlook
-        Dim sFiltre As String
 
         Curseur(True)
-        ' Format with an empty pattern gives the plain number, so lid 1234 gives "[Oid] = 1234".
-        sFiltre = "[Oid] = " & Format(lid, "")
 
         OlApp.Logon()
         DoEvents()
@@ -102,6 +111,6 @@ Module ModOutlook
 
         Curseur(False)
 
-        RetrouveContactOutlook = Oid
+        RetrouveContactOutlookFiltre = Oid
     End Function
 End Module

@@ -8,7 +8,7 @@ Module ModPeCaller
     Public TouchesContacts(1) As Touches
 
     Public ContactChanger As Boolean
-    Public AppPath As String = Path.GetDirectoryName(Assembly.GetExecutingAssembly.GetName.CodeBase)
+    Public AppPath As String = Path.GetDirectoryName(Assembly.GetExecutingAssembly.Location)
     Public ImagesHauteur As Integer = 2
 
     Public LaVersion As String = "V 2.0.1"
@@ -77,6 +77,41 @@ Module ModPeCaller
 
     Public Sub DebutAppli()
         ChargerData()
+        ChargerConfig()
+    End Sub
+
+    ''' <summary>
+    ''' Dials by the configured route: the device's phone on a Phone Edition, otherwise the GSM
+    ''' modem on LaConfig.PortCom.
+    ''' </summary>
+    Public Sub TelephonePublic(ByVal LeNum As String)
+        If LaConfig.PhoneEdition Then
+            Phone.MakeCall(FiltreNum(LeNum))
+        Else
+            AppelNum(LeNum)
+        End If
+    End Sub
+
+    Private Structure NLED_SETTINGS_INFO
+        Dim LedNum As Integer
+        Dim OffOnBlink As Integer
+        Dim TotalCycleTime As Integer
+        Dim OnTime As Integer
+        Dim OffTime As Integer
+        Dim MetaCycleOn As Integer
+        Dim MetaCycleOff As Integer
+    End Structure
+
+    Private Declare Function NLedSetDevice Lib "coredll.dll" (ByVal nDeviceId As Integer, ByRef pInput As NLED_SETTINGS_INFO) As Boolean
+
+    ''' <summary>
+    ''' Sets the notification LED: 0 off, 1 on, 2 blinking.
+    ''' </summary>
+    Public Sub GestionLed(ByVal Etat As Integer)
+        Dim wLed As NLED_SETTINGS_INFO
+        wLed.OffOnBlink = Etat
+        ' 2 is NLED_SETTINGS_INFO_ID.
+        NLedSetDevice(2, wLed)
     End Sub
 
     ' On ferme notre application
