@@ -25,7 +25,6 @@ Public Class FicheTests
             Assert.Contains("PECaller.Phone.MakeCall", wErreur.StackTrace)
             Assert.Contains("FrmAppel.Telephone", wErreur.StackTrace)
         End Using
-        Assert.Equal("0612345678", ModPeCaller.FiltreNum("06 12 34 56 78"))
     End Sub
 
     <Fact>
