@@ -83,7 +83,7 @@ Namespace PocketOutlook
         Public Function Restrict(ByVal Filter As String) As ItemCollection
             Dim wFiltre As String = Regex.Replace(Filter, """([^""]*)""", Function(m) "'" & m.Groups(1).Value.Replace("'", "''") & "'")
             If Rows.Length = 0 Then Return Me
-            Return New ItemCollection(Rows.Where(Function(r) r.Table.Select(wFiltre).Contains(r)).ToArray())
+            Return New ItemCollection(Rows.Intersect(Rows(0).Table.Select(wFiltre)).ToArray())
         End Function
     End Class
 
