@@ -19,8 +19,8 @@ Module ModData
         wFichier = AppPath & "\User.xml"
         DataPECaller = New System.Data.DataSet("PECaller")
 
-        ' Both files are needed. If either one is missing, an empty Contact table is built and
-        ' EnregistrerData writes it over User.xml.
+        ' Both files are needed. If either one is missing, the Contact table is built and its schema
+        ' written; the rows of a User.xml already there are read back before EnregistrerData.
         If File.Exists(wFichier) And File.Exists(AppPath & "\UserS.xml") Then
             ' The schema is read first so IdOutlook stays Long and IdContact stays an
             ' auto-increment Int32 instead of being inferred as text.
@@ -40,6 +40,7 @@ Module ModData
                 .Columns.Add(wColumn)
             End With
             DataPECaller.WriteXmlSchema(AppPath & "\UserS.xml")
+            If File.Exists(wFichier) Then DataPECaller.ReadXml(wFichier)
             EnregistrerData()
         End If
     End Sub
@@ -153,5 +154,6 @@ Module ModData
 
         ' The row is only marked deleted; User.xml keeps it until EnregistrerData is called.
         If wSelect.GetUpperBound(0) > -1 Then wSelect(wCompte).Delete()
+        Return wSelect.GetUpperBound(0) > -1
     End Function
 End Module

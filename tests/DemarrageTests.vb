@@ -20,6 +20,11 @@ Public Class DemarrageTests
             Montrer(wForme)
         End Using
         Assert.Equal({1L, 2L, -1L}, ModPeCaller.TouchesContacts.Select(Function(t) t.Id))
+
+        ' A User.xml whose UserS.xml is gone keeps its favourites.
+        File.Delete(Path.Combine(wDossier, "UserS.xml"))
+        ModData.ChargerData()
+        Assert.Equal("Dupont, Jean", ModData.RetrouveContactByOutlook(1).NomAffiche)
     End Sub
 
     <Fact>
