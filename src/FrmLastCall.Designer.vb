@@ -2,6 +2,7 @@ Partial Public Class FrmLastCall
     Inherits System.Windows.Forms.Form
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then wGraphics.Dispose()
         MyBase.Dispose(disposing)
     End Sub
 

@@ -10,6 +10,7 @@ Partial Public Class FrmLastCall
     Private Charger As Boolean
     Private PosPapier As Integer
     Private PosPapierPrec As Integer
+    Private PosAppui As Integer
     Dim PapierLastCall As Bitmap
     Public Sub New()
         MyBase.New()
@@ -54,10 +55,13 @@ Partial Public Class FrmLastCall
             If e.Button = MouseButtons.Left Then
                 ' Sets the drag origin so the first move measures from the press point.
                 PosPapierPrec = e.Y
+                PosAppui = e.Y
             End If
         End If
     End Sub
     Private Sub FrmLastCall_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
+        ' A release away from the press point ends a drag, not a tap.
+        If e.Y <> PosAppui Then Exit Sub
         For ig As Integer = 0 To ModLastCall.ContactLastCall.GetUpperBound(0)
             ' Subtracting PosPapier turns screen Y into image Y. With PosPapier -120, a tap at y
             ' 30 hits image y 150, inside the third 60 px band.

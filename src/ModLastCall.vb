@@ -94,8 +94,9 @@ Module ModLastCall
         For I = 0 To L - 1
             Trouv = False
 
-            ' Named entries are looked up as Outlook contacts. A match gets a photo and a
-            ' number-type icon, and anything else shows the log text without an icon.
+            ' Named entries are looked up as Outlook contacts. A match gets a photo, and a
+            ' number-type icon when the number is one of the contact's; anything else shows the
+            ' log text without an icon.
             If Not LeLog(I).Name = "" Then
                 ContLog = RetrouveContactOutlookByFileName(LeLog(I).Name)
 
@@ -136,9 +137,9 @@ Module ModLastCall
 
                     ' Falls back to the call-log name when the contact has no display name.
                     If Not LeCont.NomAffiche = "" Then
-                        ImVignette = VignetteCallLog(LeCont.Photo, LeCont.NomAffiche, LeLog(I).Number, LeLog(I).StartTime, LeLog(I).EndTime, LeLog(I).CallType, ImageType, True)
+                        ImVignette = VignetteCallLog(LeCont.Photo, LeCont.NomAffiche, LeLog(I).Number, LeLog(I).StartTime, LeLog(I).EndTime, LeLog(I).CallType, ImageType, Trouv)
                     Else
-                        ImVignette = VignetteCallLog("", LeLog(I).Name, LeLog(I).Number, LeLog(I).StartTime, LeLog(I).EndTime, LeLog(I).CallType, ImageType, True)
+                        ImVignette = VignetteCallLog("", LeLog(I).Name, LeLog(I).Number, LeLog(I).StartTime, LeLog(I).EndTime, LeLog(I).CallType, ImageType, Trouv)
                     End If
                 Else
                     ImVignette = VignetteCallLog("", LeLog(I).Name, LeLog(I).Number, LeLog(I).StartTime, LeLog(I).EndTime, LeLog(I).CallType, ImageType, False)
@@ -157,6 +158,7 @@ Module ModLastCall
 
             DrawImageT(Gr, ImVignette, PosX, PosY, 1)
             PosY += ImVignette.Height
+            ImVignette.Dispose()
         Next I
         Gr.Dispose()
         Return ImLastCall
@@ -250,6 +252,7 @@ Module ModLastCall
         ' The date is converted to text by Visual Basic using the current culture.
         SizeStr = Gr.MeasureString(StartTime, TextFont)
         Gr.DrawString(StartTime, TextFont, TextBrush, PosX, PosY)
+        ImCont.Dispose() : TextFont.Dispose() : TextFont2.Dispose() : TextBrush.Dispose() : BrushDeco.Dispose()
         Gr.Dispose()
         Return ImLastCall
 

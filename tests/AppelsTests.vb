@@ -38,14 +38,26 @@ Public Class AppelsTests
             Assert.Equal(ModDessin.ImMobile.GetPixel(0, 0), wPapier.GetPixel(60, 50))
             Assert.NotEqual(ModDessin.ImMobile.GetPixel(0, 0), wPapier.GetPixel(60, 170))
 
-            Glisser(wEcran, 120, 250, 120, 150)
-            Assert.Equal(-100, Champ(wEcran, "PosPapier"))
             ModConfig.LaConfig.PhoneEdition = True
+            ' A drag released over a band scrolls and does not dial.
+            Glisser(wEcran, 30, 250, 30, 150)
+            Assert.Equal(-100, Champ(wEcran, "PosPapier"))
             ' phone.dll can't be had: the dial is followed as far as Phone.MakeCall.
             Dim wErreur As Exception = Assert.ThrowsAny(Of Exception)(Sub() Taper(wEcran, 30, 150))
             Assert.Contains("ModPeCaller.TelephonePublic", wErreur.StackTrace)
             Assert.Contains("PECaller.Phone.MakeCall", wErreur.StackTrace)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub UnNumeroQuiNEstPasAuContactNeMontreAucuneIcone()
+        NouveauDossier("<CallLog><Call><Name>Dupont, Jean</Name><Number>0111111111</Number><StartTime>2026-12-15T10:00:00</StartTime>" &
+            "<EndTime>2026-12-15T10:00:30</EndTime><CallType>1</CallType></Call></CallLog>")
+        ModPeCaller.DebutAppli()
+        ModData.AjouterContact(New ModOutlook.ValContact("Jean", "*", 1, 0))
+        Dim wPapier As Bitmap = ModLastCall.CreationImageLast()
+        Assert.Equal(1L, ModLastCall.ContactLastCall(0).IdOutlook)
+        Assert.NotEqual(ModDessin.ImMobile.GetPixel(0, 0), wPapier.GetPixel(60, 50))
     End Sub
 
     <Fact>
