@@ -86,6 +86,8 @@ Public Class FrmConfig
         RegKey.Close()
 
         For i = NbSubKey - 1 To 0 Step -1
+            ' Cleared first, so a driver key that can't be read leaves no name from the one before.
+            CurrentNameKey = "" : ValeurCle = "" : FriendlyName = Nothing
             RegKey = Win32.Registry.LocalMachine.OpenSubKey("Drivers\Active\" _
                                         & KeyNames(i))
             Win32.Registry.LocalMachine.GetSubKeyNames()
@@ -143,8 +145,9 @@ Public Class FrmConfig
             End If
         Next i
 
+        ' Without a match the third port is chosen, or the last when there are fewer (none: -1).
         If FlagKel = False Then
-            ComboPort.SelectedIndex = 2
+            ComboPort.SelectedIndex = Math.Min(2, ComboPort.Items.Count - 1)
         End If
         ModifConfig()
 
@@ -200,11 +203,11 @@ Public Class FrmConfig
     End Sub
 
     ''' <summary>
-    ''' Saves the first five characters of the selected item. SelectedIndex must point at an
-    ''' existing item here.
+    ''' Saves the first five characters of the selected item; with no port listed the saved port
+    ''' stays.
     ''' </summary>
     Private Sub FrmConfig_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        LaConfig.PortCom = Mid(ComboPort.Items.Item(ComboPort.SelectedIndex), 1, 5)
+        If ComboPort.SelectedIndex > -1 Then LaConfig.PortCom = Mid(ComboPort.Items.Item(ComboPort.SelectedIndex), 1, 5)
         LaConfig.PECallerIDActive = ActivePECallerID.Checked
         ModifConfig()
         Me.Close()

@@ -68,6 +68,20 @@ Public Class ReglagesTests
     End Sub
 
     <Fact>
+    Public Sub SansPortLesReglagesSOuvrentEtGardentLePortEnregistre()
+        Registry.LocalMachine.DeleteSubKeyTree("Drivers", False)
+        NouveauDossier()
+        ModPeCaller.DebutAppli()
+        Using wReglages As New FrmConfig
+            Montrer(wReglages)
+            Assert.True(wReglages.Visible)
+            Assert.Equal(0, wReglages.ComboPort.Items.Count)
+            wReglages.Close()
+        End Using
+        Assert.Equal("COM1:", ModConfig.LaConfig.PortCom)
+    End Sub
+
+    <Fact>
     Public Sub SansFichierLaConfigurationPrendSesValeursParDefaut()
         NouveauDossier()
         ModConfig.LaConfig = Nothing
