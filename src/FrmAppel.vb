@@ -135,6 +135,7 @@ Public Class FrmAppel
         ' The furthest keys end at X 150 + 66 = 216 and Y 160 + 45 = 205, inside 225 by 215.
         HauteurForm = 215
         LargeurForm = 225
+        If Not PapierAppel Is Nothing Then PapierAppel.Dispose()
         PapierAppel = New Bitmap(LargeurForm, HauteurForm)
         Dim p As Graphics = Graphics.FromImage(PapierAppel)
         ' The inclusive bound adds one tile past each edge, and the overhang is clipped. The page
@@ -157,6 +158,7 @@ Public Class FrmAppel
         ImgageRectangle.Width = VignetteAppel.Width
         ImgageRectangle.Height = VignetteAppel.Height
         p.DrawImage(VignetteAppel, ImgageRectangle, 0, 0, VignetteAppel.Width, VignetteAppel.Height, GraphicsUnit.Pixel, attr)
+        VignetteAppel.Dispose()
         Dim X1 As Integer
         ' Key 10 is drawn only when delete is shown, as it is only defined then.
         If AffichageToucheEfface Then

@@ -3,6 +3,8 @@ Partial Class FrmEditPhoto
 
     'La méthode substituée Dispose du formulaire effectue un nettoyage de la liste des composants.
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then wGraphics.Dispose()
+        If disposing And Not PapierEditPhoto Is Nothing Then PapierEditPhoto.Dispose()
         MyBase.Dispose(disposing)
     End Sub
 

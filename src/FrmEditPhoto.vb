@@ -59,6 +59,7 @@ Public Class FrmEditPhoto
         ' A 60-pixel thumbnail, the 20-pixel name box and a 45-pixel key give 150.
         Dim HauteurPage As Integer = VignetteAppel.Height + TextAffiche.Height + ImToucheEdit.Height + 25
         Dim LargeurPage As Integer = ImPapier.Width
+        If Not PapierEditPhoto Is Nothing Then PapierEditPhoto.Dispose()
         PapierEditPhoto = New Bitmap(LargeurPage, HauteurPage)
         Dim p As Graphics = Graphics.FromImage(PapierEditPhoto)
 
@@ -83,6 +84,7 @@ Public Class FrmEditPhoto
         Me.Width = PapierEditPhoto.Width
         Me.Location = ModPeCaller.CentrerForm(Me)
         Me.Top = 27
+        VignetteAppel.Dispose()
         p.Dispose()
 
     End Function

@@ -3,6 +3,7 @@ Partial Class FrmMain
 
     'Form remplace la méthode Dispose pour nettoyer la liste des composants.
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then wGraphics.Dispose()
         MyBase.Dispose(disposing)
     End Sub
 

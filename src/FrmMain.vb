@@ -54,6 +54,7 @@ Public Class FrmMain
     Private Sub FrmMain_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
 
         ' A Graphics covers the form only as large as it was when taken: take it again.
+        wGraphics.Dispose()
         wGraphics = CreateGraphics()
         ' The board is rebuilt only when SE() returns a new value, not on every resize.
         If Orientation <> SE() Then

@@ -2,6 +2,7 @@ Partial Class FrmOutlook
     Inherits System.Windows.Forms.Form
 
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then wGraphics.Dispose()
         MyBase.Dispose(disposing)
     End Sub
 

@@ -64,6 +64,7 @@ Public Class FrmOutlook
     Private Sub FrmOutlook_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
 
         ' A Graphics covers the form only as large as it was when taken: take it again.
+        wGraphics.Dispose()
         wGraphics = CreateGraphics()
         If Orientation <> SE() Then
             Orientation = SE()
@@ -165,6 +166,8 @@ Public Class FrmOutlook
                                         Next
                                     End If
                                     wGraphicTemp.Dispose()
+                                    wPapierTemp.Dispose()
+                                    wImageTemp.Dispose()
                                     PosContact = 0
                                     PosContactPrec = 0
                                     TouchePrec = wCompte

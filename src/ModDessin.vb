@@ -56,6 +56,7 @@ Module ModDessin
         Dim ImRes As New Bitmap(Image.Width + 4, Image.Height + 4)
         GrImage = Graphics.FromImage(ImRes)
         GrImage.DrawImage(Image, 2, 2)
+        Image.Dispose()
         Image = ImRes
         GrImage.Dispose()
     End Sub
