@@ -71,8 +71,11 @@ Module Aide
         Dim wErreur As Exception = Nothing
         Dim wTimer As New Timer With {.Interval = 200}
         AddHandler wTimer.Tick, Sub()
+                                    If Application.OpenForms.Count = 0 Then Return
                                     Dim wHaut As Form = Application.OpenForms(Application.OpenForms.Count - 1)
-                                    If Not wHaut.Modal Or wVues.Contains(wHaut) Or wFait = Etapes.Length Then Return
+                                    ' Mono marks a screen modal and shows it before its Load has run (Form.IsLoaded).
+                                    Dim wCharge As Boolean = GetType(Form).GetProperty("IsLoaded", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(wHaut)
+                                    If Not wHaut.Modal Or Not wCharge Or wVues.Contains(wHaut) Or wFait = Etapes.Length Then Return
                                     wVues.Add(wHaut)
                                     wFait += 1
                                     ' Run from the queue, so that the timer goes on ticking in the screens the step opens.
