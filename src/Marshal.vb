@@ -71,13 +71,14 @@ Public NotInheritable Class Marshal
             Return IntPtr.Zero
         Else
             Dim wNbrCar As Integer = System.Runtime.InteropServices.Marshal.SizeOf(s)
-            ' SizeOf on an Integer is 4, so 10 zero-filled bytes; a zero argument gets no block at
-            ' all.
+            ' SizeOf on an Integer is 4, so 10 zero-filled bytes that start with the value; a zero
+            ' argument gets no block at all.
             Dim wLongueur As Integer = 2 * (1 + wNbrCar)
             Dim wHLocal As IntPtr = AllocHLocal(wLongueur)
             If wHLocal.ToInt32() = 0 Then
                 Throw New OutOfMemoryException
             Else
+                System.Runtime.InteropServices.Marshal.WriteInt32(wHLocal, s)
                 Return wHLocal
             End If
         End If
@@ -99,7 +100,7 @@ Public NotInheritable Class Marshal
         End Function
 
         <DllImport("coredll.dll", EntryPoint:="LocalReAlloc", SetLastError:=True)> _
-        Public Shared Function LocalReAlloc(ByVal hMem As IntPtr, ByVal uBytes As Long, ByVal fuFlags As Long) As IntPtr
+        Public Shared Function LocalReAlloc(ByVal hMem As IntPtr, ByVal uBytes As Integer, ByVal fuFlags As Integer) As IntPtr
         End Function
 
         Private Sub New()

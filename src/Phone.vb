@@ -71,7 +71,7 @@ Public Class Phone
 
         'The string buffer must have a terminting null character
 
-        PhoneNumber.Insert(PhoneNumber.Length, " ")
+        PhoneNumber = PhoneNumber.Insert(PhoneNumber.Length, vbNullChar)
         Dim PhoneByteArray() As Char
         PhoneByteArray = PhoneNumber.ToCharArray()
 
@@ -79,8 +79,8 @@ Public Class Phone
         pmcf.cbSize = System.Runtime.InteropServices.Marshal.SizeOf(pmcf)
 
 
-        'Setup unmanaged a pointer
-        PhoneNumberPTR = Marshal.AllocHLocal(PhoneByteArray.Length)
+        'Setup unmanaged a pointer, two bytes a character
+        PhoneNumberPTR = Marshal.AllocHLocal(PhoneByteArray.Length * 2)
 
         'No need to pass this as a byval because we are doing a COPY
         System.Runtime.InteropServices.Marshal.Copy(PhoneByteArray, 0, PhoneNumberPTR, PhoneByteArray.Length) 'Marshall the data
@@ -96,6 +96,7 @@ Public Class Phone
 
         ' The result is not inspected, so the outcome of the call never reaches the caller.
         Dim result As IntPtr = PhoneMakeCall(pmcf)
+        Marshal.FreeHLocal(PhoneNumberPTR)
     End Sub
 
 End Class
