@@ -88,10 +88,11 @@ Module ModSerial2
         Dim StartTime As Long = Environment.TickCount
 
         ' Only the reply's ending is checked, so an OK followed by more data keeps waiting. The
-        ' wait lasts at most 20000 ms.
+        ' wait lasts at most 20000 ms, counted modulo 2^32 so that a tick count that wraps still
+        ' ends it.
         Do Until Right(RSBuffer, 4) = "OK" & vbCrLf Or
                  Right(RSBuffer, 7) = "ERROR" & vbCrLf Or
-                StartTime + Valdelay < Environment.TickCount
+                ((Environment.TickCount - StartTime) And &HFFFFFFFFL) > Valdelay
 
             RSBuffer = RSBuffer & ReponseModem()
             DoEvents()
@@ -103,7 +104,7 @@ Module ModSerial2
             GereBufferIn = False
         End If
         ' A reply completed after the deadline still counts as a failure.
-        If StartTime + Valdelay < Environment.TickCount Then
+        If ((Environment.TickCount - StartTime) And &HFFFFFFFFL) > Valdelay Then
             GereBufferIn = False
         End If
         ' The whole reply stays in BufferIn for the caller, such as DonneModelGSM.

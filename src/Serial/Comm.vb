@@ -83,28 +83,16 @@ Public Class Comm
    End Structure
    ''' <summary>
    ''' Passed ByRef to GetCommState and SetCommState. Its fields are filled in order, so do not
-   ''' reorder them.
+   ''' reorder them; the native flags share one 32-bit field, bit by bit, and the chars are
+   ''' one byte each (28 bytes in all).
    ''' </summary>
    Private Structure DCB
       Dim DCBlength As Integer
       Dim BaudRate As Integer
-      Dim fBinary As Integer
-      Dim fParity As Integer
-      Dim fOutxCtsFlow As Integer
-      Dim fOutxDsrFlow As Integer
-      Dim fDtrControl As Integer
-      Dim fDsrSensitivity As Integer
-      Dim fTXContinueOnXoff As Integer
-      Dim fOutX As Integer
-      Dim fInX As Integer
-      Dim fErrorChar As Integer
-      Dim fNull As Integer
-      Dim fRtsControl As Integer
-      Dim fAbortOnError As Integer
-      Dim fDummy2 As Integer
-      Dim wReserved As Integer
-      Dim XonLim As Integer
-      Dim XoffLim As Integer
+      Dim fBitFields As Integer
+      Dim wReserved As Short
+      Dim XonLim As Short
+      Dim XoffLim As Short
       Dim ByteSize As Byte
       Dim Parity As Byte
       Dim StopBits As Byte
@@ -113,7 +101,7 @@ Public Class Comm
       Dim ErrorChar As Char
       Dim EofChar As Char
       Dim EvtChar As Char
-      Dim wReserved1 As Integer
+      Dim wReserved1 As Short
    End Structure
    Private Class OVERLAPPED
       Public Internal As Integer
@@ -156,7 +144,7 @@ Public Class Comm
    Private Declare Function WriteFile Lib "Coredll" (ByVal hFile As Integer, _
                                                      ByVal lpBuffer() As Byte, _
                                                      ByVal nNumberOfBytesToWrite As Integer, _
-                                                     ByVal lpNumberOfBytesWritten As Integer, _
+                                                     ByRef lpNumberOfBytesWritten As Integer, _
                                                      ByVal lpOverlapped As Comm.OVERLAPPED) As Integer
 #End Region
 
@@ -183,7 +171,7 @@ Public Class Comm
 
       hComm = -1
       If (hComm = -1) Then
-         Close(hComm)
+         mintHandle = Close(mintHandle)
       Else
          Return -1
       End If
@@ -199,25 +187,18 @@ Public Class Comm
          lRetVal = PurgeComm(hFile, PURGE_TXCLEAR Or PURGE_RXCLEAR)
 
          'Get DCB
+         COMMPROP.DCBlength = System.Runtime.InteropServices.Marshal.SizeOf(COMMPROP)
          lRetVal = GetCommState(hFile, COMMPROP)
 
-         'DCB Structure properties
-         COMMPROP.fBinary = 1       'Must be set to 1
-         COMMPROP.fParity = 1       'enable parity checking
-         COMMPROP.fOutxCtsFlow = 0  'CTS flow control
-         COMMPROP.fOutxDsrFlow = 0  'DSR flow control
-         COMMPROP.fDtrControl = 1   'DTR flow control
-         COMMPROP.fDsrSensitivity = 0
-         COMMPROP.fTXContinueOnXoff = 1
-         COMMPROP.fOutX = 0         'XON/XOFF flow control for transmission
-         COMMPROP.fInX = 0          'XON/XOFF flow control for reception
-         COMMPROP.fErrorChar = 0    'error character
-         COMMPROP.fNull = 0         'restore discarded bytes flow control
-         COMMPROP.fRtsControl = 1   'set handshaking to RTS enabled
-
-         COMMPROP.fAbortOnError = 0
-         COMMPROP.StopBits = stopbits 'set number of stop bits
-         COMMPROP.ByteSize = databits 'set databits
+         'DCB Structure properties, bit 0 up, the 17 spare high bits kept:
+         'fBinary 1 (must be set to 1), fParity 1 (enable parity checking), fOutxCtsFlow 0 (CTS
+         'flow control), fOutxDsrFlow 0 (DSR flow control), fDtrControl 1 (2 bits, DTR flow
+         'control), fDsrSensitivity 0, fTXContinueOnXoff 1, fOutX 0 and fInX 0 (XON/XOFF flow
+         'control), fErrorChar 0, fNull 0, fRtsControl 1 (2 bits, set handshaking to RTS
+         'enabled), fAbortOnError 0
+         COMMPROP.fBitFields = (COMMPROP.fBitFields And &HFFFF8000) Or &H1 Or &H2 Or &H10 Or &H80 Or &H1000
+         COMMPROP.StopBits = Me.StopBits - 1 'set number of stop bits: 0, 1, 2 for 1, 1.5, 2
+         COMMPROP.ByteSize = Me.DataBits 'set databits, as a count
          COMMPROP.Parity = parity   'set parity bit
          COMMPROP.BaudRate = baudrate 'set baudrate
          COMMPROP.XonChar = Chr(1)  'set XON character
@@ -289,14 +270,15 @@ Public Class Comm
 
 
    ''' <summary>
-   ''' Setting the port probes it by opening and closing it at once. It throws if the port cannot be
-   ''' opened, and leaves mintHandle at -1.
+   ''' Setting the port closes any open one, then probes it by opening and closing it at once. It
+   ''' throws if the port cannot be opened, and leaves mintHandle at -1.
    ''' </summary>
    Public Property CommPort() As String
       Get
          CommPort = CStr(mintPort)
       End Get
       Set(ByVal Value As String)
+         mintHandle = Close(mintHandle)
          mintPort = Value
          mintHandle = CreateFile(mintPort, GENERIC_READ Or GENERIC_WRITE, 0, 0, OPEN_EXISTING, 0, 0)
          If mintHandle = INVALID_HANDLE_VALUE Then
@@ -460,7 +442,7 @@ Public Class Comm
 #Region "Public Functions"
    ''' <summary>
    ''' A number of 0 means read up to InputLen bytes. The bytes read are decoded as ASCII. On a read
-   ''' failure the port is marked closed and an exception is thrown. When the port is closed,
+   ''' failure the port is closed and an exception is thrown. When the port is closed,
    ''' Nothing is returned.
    ''' </summary>
    Public Function Input(Optional ByVal number As Integer = 0) As String
@@ -480,7 +462,7 @@ Public Class Comm
          ovl = New OVERLAPPED
          lRetVal = ReadFile(mintHandle, mbytRxBuffer, number, dwBytesRead, ovl)
          If lRetVal = 0 Then
-            mintHandle = -1
+            mintHandle = Close(mintHandle)
             Throw New System.Exception("Error reading COM:" & mintPort)
          Else
             Return enc.GetString(mbytRxBuffer, 0, dwBytesRead)
