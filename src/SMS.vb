@@ -95,7 +95,8 @@ Public Class SMS
 
     ''' <summary>
     ''' Failures while opening, building or sending are shown in a message box and not rethrown, so
-    ''' the caller cannot tell whether the message left. SmsClose is attempted in every case.
+    ''' the caller cannot tell whether the message left. SmsClose is attempted and the buffers are
+    ''' freed in every case.
     ''' </summary>
     Public Shared Sub SendMessage(ByVal sPhoneNumber As String, ByVal sMessage As String)
         Dim hsms As IntPtr = IntPtr.Zero
@@ -136,10 +137,10 @@ Public Class SMS
             bAddressBuffer = System.Text.Encoding.Unicode.GetBytes(sPhoneNumber)
 
             'Put it all together
-            ReDim ByteArray(bAddressType.Length + bAddressBuffer.Length)
+            ReDim ByteArray(bAddressType.Length + bAddressBuffer.Length + 1)
             ' Address layout is a 4-byte address type (0) followed by the UTF-16 number. For "123"
-            ' that is 4 + 6 = 10 bytes, and the upper bound of 10 adds one more zero byte at the
-            ' end.
+            ' that is 4 + 6 = 10 bytes, and the upper bound of 11 adds two zero bytes at the end,
+            ' the wide terminator.
             System.Array.Copy(bAddressType, 0, ByteArray, 0, bAddressType.Length)
             System.Array.Copy(bAddressBuffer, 0, ByteArray, bAddressType.Length, bAddressBuffer.Length)
 
@@ -171,6 +172,9 @@ Public Class SMS
                 CType(SMS_DATA_ENCODING.SMSDE_OPTIMAL, Integer), _
                 CType(SMS_OPTION_DELIVERY_NONE, Integer), _
                 0)
+            If Not (hsms.ToInt32 = 0) Then
+                Throw New System.Exception("Could not send SMS.")
+            End If
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)
@@ -184,6 +188,8 @@ Public Class SMS
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
+        Marshal.FreeHLocal(PhoneAddressPTR)
+        Marshal.FreeHLocal(MessagePTR)
     End Sub
 
 End Class

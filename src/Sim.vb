@@ -62,13 +62,15 @@ Public Class Sim
     End Function
 
     ''' <summary>
-    ''' The buffer is 513 bytes (upper bound 512). A non-zero result from SmsGetPhoneNumber throws.
+    ''' The buffer is 516 bytes (upper bound 515): the 4-byte address type, then 256 wide chars. A
+    ''' non-zero result from SmsGetPhoneNumber, or a failing call, throws.
     ''' </summary>
     Public Shared Function GetPhoneNumber() As PhoneAddress
-        Dim mByte(512) As Byte
+        Dim mByte(515) As Byte
         Dim bBuff() As Byte
         Dim PhoneNumber As New PhoneAddress
         Dim PhoneNumberPTR As IntPtr
+        Dim AddressPTR As IntPtr
         Dim returnVal As IntPtr = IntPtr.Zero
 
         bBuff = mByte
@@ -81,12 +83,14 @@ Public Class Sim
             returnVal = SmsGetPhoneNumber(PhoneNumberPTR)
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            returnVal = New IntPtr(-1)
         End Try
 
-        'Cannot deallocate because data pointer is still needed!
+        'Deallocated here only on failure, because data pointer is still needed!
         'IntPtr.Zero is not equal to "" or vbnullstring
         '(which are both equal to eachother in VB)
         If Not (returnVal.ToInt32 = 0) Then
+            Marshal.FreeHLocal(PhoneNumberPTR)
             Throw New System.Exception("Could not get phone number from SIM")
         End If
 
@@ -95,17 +99,19 @@ Public Class Sim
         PhoneNumber.AddressType = System.Runtime.InteropServices.Marshal.ReadInt32(PhoneNumberPTR)
 
         'skip ADDRESS TYPE
-        PhoneNumberPTR = System.Runtime.InteropServices.Marshal.SizeOf(PhoneNumber.AddressType) + PhoneNumberPTR.ToInt32
+        AddressPTR = System.Runtime.InteropServices.Marshal.SizeOf(PhoneNumber.AddressType) + PhoneNumberPTR.ToInt32
 
         'The next 512bytes are a wide char array so read it as Unicode
-        PhoneNumber.Address = System.Runtime.InteropServices.Marshal.PtrToStringUni(PhoneNumberPTR)
+        PhoneNumber.Address = System.Runtime.InteropServices.Marshal.PtrToStringUni(AddressPTR)
+        Marshal.FreeHLocal(PhoneNumberPTR)
 
         Return PhoneNumber
     End Function
 
     ''' <summary>
     ''' Steps are: initialise, get record info, read record 0, keep printable bytes, deinitialise.
-    ''' Any non-zero result from the three SIM calls throws "Could not…" exceptions.
+    ''' Any non-zero result from the three SIM calls throws "Could not…" exceptions, after
+    ''' deinitialising once initialised.
     ''' </summary>
     Public Shared Function GetServiceProvider() As String
         Dim bData() As Byte
@@ -137,6 +143,7 @@ Public Class Sim
         returnVal = SimGetRecordInfo(hSim, SERVICE_PROVIDER, SimData)
 
         If Not (returnVal.ToInt32 = 0) Then
+            SimDeinitialize(hSim)
             Throw New System.Exception("Could not read service provider info from SMS.")
         End If
 
@@ -149,6 +156,7 @@ Public Class Sim
         'Read Record
         returnVal = SimReadRecord(hSim, SERVICE_PROVIDER, SimData.dwRecordType, IntPtr.Zero, bData, bData.Length, lpdwBytesRead)
         If Not (returnVal.ToInt32 = 0) Then
+            SimDeinitialize(hSim)
             Throw New System.Exception("Could not read service provider  from SMS.")
         End If
 
@@ -169,7 +177,7 @@ Public Class Sim
         SimDeinitialize(hSim)
 
         'Convert the user data to a string and return it
-        Return System.Text.Encoding.ASCII.GetString(bData2, 0, bData2.Length)
+        Return System.Text.Encoding.ASCII.GetString(bData2, 0, x)
     End Function
 
 End Class
