@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports Addot
+Imports Microsoft
 
 ''' <summary>
 ''' Settings form. Exactly one of PhoneEdition and PPCGSM is kept checked, the port list is enabled
@@ -62,15 +62,12 @@ Public Class FrmConfig
         Dim CurrentNameKey As String
         Dim PortNames2(30) As String
         Dim RegKey As Win32.RegistryKey
-        Dim clReg As Win32.Registry
         Dim ValeurCle As String
         Dim FriendlyName As String
         Dim i As Short
         Dim j As Short
 
         Dim FlagKel As Boolean
-
-        clReg = New Win32.Registry
 
         ' Any failing registry step is skipped and the next statement runs, so a missing or
         ' unreadable key does not abort the list.

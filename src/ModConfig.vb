@@ -70,9 +70,9 @@ Module ModConfig
     ''' </summary>
     Public Function IsPhoneEdition() As Boolean
 
-        Dim wCle As Addot.Win32.RegistryKey
+        Dim wCle As Microsoft.Win32.RegistryKey
 
-        wCle = Addot.Win32.Registry.LocalMachine.OpenSubKey("System\State\Phone")
+        wCle = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("System\State\Phone")
         If wCle Is Nothing Then Return False
         wCle.Close()
         Return True
