@@ -126,7 +126,7 @@ Public Class FrmAppel
     Private Function GenerePapierAppel()
         Dim X, Y As Integer
         Dim attr As New System.Drawing.Imaging.ImageAttributes
-        Dim ImgageRectangle As Rectangle
+        Dim ImageRectangle As Rectangle
         Dim HauteurForm, LargeurForm, Emplacement As Integer
         Dim VignetteAppel As Bitmap
         Emplacement = (((PosGridY - (ImagesHauteur * ImRouge.Height)) / ImagesHauteur) + 1)
@@ -137,12 +137,12 @@ Public Class FrmAppel
         LargeurForm = 225
         If Not PapierAppel Is Nothing Then PapierAppel.Dispose()
         PapierAppel = New Bitmap(LargeurForm, HauteurForm)
-        Dim p As Graphics = Graphics.FromImage(PapierAppel)
+        Dim GrPapier As Graphics = Graphics.FromImage(PapierAppel)
         ' The inclusive bound adds one tile past each edge, and the overhang is clipped. The page
         ' is covered even when its size is not a multiple of the tile.
         For X = 0 To PapierAppel.Width Step ImPapier.Width
             For Y = 0 To PapierAppel.Height Step ImPapier.Height
-                p.DrawImage(ImPapier, X, Y)
+                GrPapier.DrawImage(ImPapier, X, Y)
             Next
         Next
 
@@ -153,31 +153,31 @@ Public Class FrmAppel
             VignetteAppel = ModDessin.CreationVignette(OutlookEncours.FileAs, ContactEnCours.Photo)
         End If
         ' Centres an ImRouge-wide thumbnail on X = 40. With ImRouge 60 pixels wide, X = 10.
-        ImgageRectangle.X = 40 - (ImRouge.Width / 2)
-        ImgageRectangle.Y = 10
-        ImgageRectangle.Width = VignetteAppel.Width
-        ImgageRectangle.Height = VignetteAppel.Height
-        p.DrawImage(VignetteAppel, ImgageRectangle, 0, 0, VignetteAppel.Width, VignetteAppel.Height, GraphicsUnit.Pixel, attr)
+        ImageRectangle.X = 40 - (ImRouge.Width / 2)
+        ImageRectangle.Y = 10
+        ImageRectangle.Width = VignetteAppel.Width
+        ImageRectangle.Height = VignetteAppel.Height
+        GrPapier.DrawImage(VignetteAppel, ImageRectangle, 0, 0, VignetteAppel.Width, VignetteAppel.Height, GraphicsUnit.Pixel, attr)
         VignetteAppel.Dispose()
-        Dim X1 As Integer
+        Dim DerniereTouche As Integer
         ' Key 10 is drawn only when delete is shown, as it is only defined then.
         If AffichageToucheEfface Then
-            X1 = 10
+            DerniereTouche = 10
         Else
-            X1 = 9
+            DerniereTouche = 9
         End If
-        For X = 0 To X1
+        For X = 0 To DerniereTouche
             ' Key 8 is the thumbnail already drawn above.
             If X <> 8 Then
                 If ToucheAppel(X).Enabled Then
-                    p.DrawImage(ToucheAppel(X).ImageOn, ToucheAppel(X).X, ToucheAppel(X).Y)
+                    GrPapier.DrawImage(ToucheAppel(X).ImageOn, ToucheAppel(X).X, ToucheAppel(X).Y)
                 Else
-                    p.DrawImage(ToucheAppel(X).Image, ToucheAppel(X).X, ToucheAppel(X).Y)
+                    GrPapier.DrawImage(ToucheAppel(X).Image, ToucheAppel(X).X, ToucheAppel(X).Y)
                 End If
             End If
         Next
         ModDessin.AjoutBordure(PapierAppel)
-        p.Dispose()
+        GrPapier.Dispose()
     End Function
     Private Sub ReDraw()
         If Loader Then

@@ -60,14 +60,14 @@ Public Class FrmConfig
         Dim NbSubKey As Short
         Dim KeyNames(30) As String
         Dim CurrentNameKey As String
-        Dim PortNames2(30) As String
+        Dim PortNames(30) As String
         Dim RegKey As Win32.RegistryKey
         Dim ValeurCle As String
         Dim FriendlyName As String
         Dim i As Short
         Dim j As Short
 
-        Dim FlagKel As Boolean
+        Dim PortTrouve As Boolean
 
         ' Any failing registry step is skipped and the next statement runs, so a missing or
         ' unreadable key does not abort the list.
@@ -75,10 +75,10 @@ Public Class FrmConfig
         RegKey = Win32.Registry.LocalMachine.OpenSubKey("Drivers\Active")
         NbSubKey = RegKey.SubKeyCount
 
-        ' Both arrays get NbSubKey + 1 slots. PortNames2 keeps that size, so the unused slots stay
+        ' Both arrays get NbSubKey + 1 slots. PortNames keeps that size, so the unused slots stay
         ' Nothing.
         ReDim KeyNames(NbSubKey)
-        ReDim PortNames2(NbSubKey)
+        ReDim PortNames(NbSubKey)
         KeyNames = RegKey.GetSubKeyNames
         RegKey.Close()
 
@@ -116,7 +116,7 @@ Public Class FrmConfig
                         ' j is incremented before storing, so slot 0 is never filled and j ends as
                         ' the count of kept ports.
                         j = j + 1
-                        PortNames2(j) = CurrentNameKey & " " & FriendlyName
+                        PortNames(j) = CurrentNameKey & " " & FriendlyName
                     End If
                 End If
             End If
@@ -124,12 +124,12 @@ Public Class FrmConfig
         On Error GoTo 0
 
         ' Nothing sorts before any string, so the j kept names end up in the last j slots.
-        System.Array.Sort(PortNames2)
+        System.Array.Sort(PortNames)
 
         ' Reads those last j slots. For example, NbSubKey = 10 and j = 3 gives indices 8, 9 and
         ' 10.
         For i = 1 To j
-            ComboPort.Items.Add(PortNames2(NbSubKey - j + i))
+            ComboPort.Items.Add(PortNames(NbSubKey - j + i))
         Next
 
         For i = 0 To ComboPort.Items.Count - 1
@@ -137,13 +137,13 @@ Public Class FrmConfig
             ' saved on close.
             If StrComp(Mid(CStr(ComboPort.Items.Item(i)), 1, 5), LaConfig.PortCom) = 0 Then
                 ComboPort.SelectedIndex = i
-                FlagKel = True
+                PortTrouve = True
                 Exit For
             End If
         Next i
 
         ' Without a match the third port is chosen, or the last when there are fewer (none: -1).
-        If FlagKel = False Then
+        If PortTrouve = False Then
             ComboPort.SelectedIndex = Math.Min(2, ComboPort.Items.Count - 1)
         End If
         ModifConfig()

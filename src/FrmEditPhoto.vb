@@ -26,7 +26,7 @@ Public Class FrmEditPhoto
     ''' <summary>
     ''' When True, saving adds a new record instead of modifying one.
     ''' </summary>
-    Dim NewPhoto As Boolean
+    Dim NewContact As Boolean
     Private Sub FrmEditPhoto_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Loader = False
         ' Both records must be fetched before the page is built, which reads each of them.
@@ -42,7 +42,7 @@ Public Class FrmEditPhoto
     ''' </summary>
     Private Function GenerePapierEditPhoto()
         Dim attr As New System.Drawing.Imaging.ImageAttributes
-        Dim ImgageRectangle As Rectangle
+        Dim ImageRectangle As Rectangle
         Dim VignetteAppel As Bitmap
         ' Pure red pixels of the thumbnail are skipped, letting the paper show through.
         attr.SetColorKey(Color.Red, Color.Red)
@@ -61,31 +61,31 @@ Public Class FrmEditPhoto
         Dim LargeurPage As Integer = ImPapier.Width
         If Not PapierEditPhoto Is Nothing Then PapierEditPhoto.Dispose()
         PapierEditPhoto = New Bitmap(LargeurPage, HauteurPage)
-        Dim p As Graphics = Graphics.FromImage(PapierEditPhoto)
+        Dim GrPapier As Graphics = Graphics.FromImage(PapierEditPhoto)
 
         For x As Integer = 0 To PapierEditPhoto.Width Step ImPapier.Width
             For y As Integer = 0 To PapierEditPhoto.Height Step ImPapier.Height
-                p.DrawImage(ImPapier, x, y)
+                GrPapier.DrawImage(ImPapier, x, y)
             Next
         Next
         ' The page is exactly ImPapier wide. A 98-pixel page and a 60-pixel thumbnail give X = 19.
-        ImgageRectangle.X = (ImPapier.Width / 2) - (VignetteAppel.Width / 2)
-        ImgageRectangle.Y = 5
-        ImgageRectangle.Width = VignetteAppel.Width
-        ImgageRectangle.Height = VignetteAppel.Height
-        p.DrawImage(VignetteAppel, ImgageRectangle, 0, 0, VignetteAppel.Width, VignetteAppel.Height, GraphicsUnit.Pixel, attr)
+        ImageRectangle.X = (ImPapier.Width / 2) - (VignetteAppel.Width / 2)
+        ImageRectangle.Y = 5
+        ImageRectangle.Width = VignetteAppel.Width
+        ImageRectangle.Height = VignetteAppel.Height
+        GrPapier.DrawImage(VignetteAppel, ImageRectangle, 0, 0, VignetteAppel.Width, VignetteAppel.Height, GraphicsUnit.Pixel, attr)
         TextAffiche.Top = VignetteAppel.Height + 10
         TextAffiche.Width = ImRouge.Width
         TextAffiche.Left = (PapierEditPhoto.Width / 2) - (TextAffiche.Width / 2)
 
-        p.DrawImage(ModDessin.CreationToucheAppel("Ok", ImToucheEdit), CInt((ImPapier.Width / 2) - (ImToucheEdit.Width / 2)), TextAffiche.Top + TextAffiche.Height + 5)
+        GrPapier.DrawImage(ModDessin.CreationToucheAppel("Ok", ImToucheEdit), CInt((ImPapier.Width / 2) - (ImToucheEdit.Width / 2)), TextAffiche.Top + TextAffiche.Height + 5)
         ModDessin.AjoutBordure(PapierEditPhoto)
         Me.Height = PapierEditPhoto.Height
         Me.Width = PapierEditPhoto.Width
         Me.Location = ModPeCaller.CentrerForm(Me)
         Me.Top = 27
         VignetteAppel.Dispose()
-        p.Dispose()
+        GrPapier.Dispose()
 
     End Function
     Private Sub ReDraw()
@@ -110,7 +110,7 @@ Public Class FrmEditPhoto
             If OpenFileDialog1.FileName <> "" Then
                 ' An empty stored name is taken as having no record yet.
                 If ContactEnCours.NomAffiche = "" Then
-                    NewPhoto = True
+                    NewContact = True
                 End If
                 ' Copied first, since the rebuild resets the name box from NomAffiche.
                 ContactEnCours.NomAffiche = TextAffiche.Text
@@ -122,15 +122,15 @@ Public Class FrmEditPhoto
         End If
         If e.Y > TextAffiche.Top + TextAffiche.Height Then
             ' As for a photo, an empty stored name means there is no record yet.
-            If (TexteTempo <> TextAffiche.Text Or ContactEnCours.NomAffiche = "") And NewPhoto = False Then
-                NewPhoto = True
+            If (TexteTempo <> TextAffiche.Text Or ContactEnCours.NomAffiche = "") And NewContact = False Then
+                NewContact = True
             End If
 
             ContactEnCours.NomAffiche = TextAffiche.Text
             If ContactEnCours.Photo = "" Then
                 ContactEnCours.Photo = "*"
             End If
-            If NewPhoto Then
+            If NewContact Then
                 ContactEnCours.IdOutlook = AppelEnCours
                 ModData.AjouterContact(ContactEnCours)
             Else

@@ -233,7 +233,7 @@ Public Class FrmOutlook
         Dim wGraphic As Graphics
         Dim wCompte2 As Integer
         Dim wPosY As Integer
-        Dim wTouche As Integer
+        Dim wPosCaseSupp As Integer
         Dim wImageAttributes As ImageAttributes
         Dim wRecDestination As Rectangle
         Dim wHauteurPlanche As Integer
@@ -241,7 +241,7 @@ Public Class FrmOutlook
         Dim wPosX As Integer
         Dim wPosY2 As Integer
         Dim wResteDivision As Integer
-        Dim wPlus As Integer
+        Dim wHauteur As Integer
 
         LettreDebutEnCours = LettreDebut
         LettreFinEnCours = LettreFin
@@ -280,11 +280,11 @@ Public Class FrmOutlook
 
         ' Gap between cards is the space left after ImagesHauteur cards, shared out, plus 1. E.g.
         ' PosGridY 250, card height 70 and 3 rows give (250-210)/3+1 = 14.33, stored as 14.
-        wTouche = (PosGridY - (ImagesHauteur * ImRouge.Height)) / ImagesHauteur + 1
+        wPosCaseSupp = (PosGridY - (ImagesHauteur * ImRouge.Height)) / ImagesHauteur + 1
         wHauteurPlanche = PosGridY
         ' Column count rounds up: 7 cards in 3 rows give Int(7/3)+1 = 3 columns.
         wResteDivision = IIf(Trouve Mod ImagesHauteur > 0, 1, 0)
-        wLargeurPlanche = ((wTouche + ImRouge.Width) * (Int(Trouve / ImagesHauteur) + wResteDivision) + wTouche)
+        wLargeurPlanche = ((wPosCaseSupp + ImRouge.Width) * (Int(Trouve / ImagesHauteur) + wResteDivision) + wPosCaseSupp)
         ' Never narrower than the screen, so the clamp in ReDraw keeps PosContact at or below 0.
         If wLargeurPlanche < Screen.PrimaryScreen.WorkingArea.Width Then wLargeurPlanche = Screen.PrimaryScreen.WorkingArea.Width
         PapierOutlook = New Bitmap(wLargeurPlanche, wHauteurPlanche)
@@ -297,7 +297,7 @@ Public Class FrmOutlook
             Next
         Next
 
-        wPosX = wTouche
+        wPosX = wPosCaseSupp
         wPosY = 1
         ' The Restrict collection is indexed from 1.
         For wCompte = 1 To wcollection.Count
@@ -318,24 +318,24 @@ Public Class FrmOutlook
                 .AssistantTelephoneNumber = wContact.AssistantTelephoneNumber
                 .IdOutlook = wContact.Oid
             End With
-            wFicheContact = FicheOutlook(wValContact, wPlus)
+            wFicheContact = FicheOutlook(wValContact, wHauteur)
             TouchesContactsOutlook(wCompte).X = wPosX
             TouchesContactsOutlook(wCompte).Y = wPosY
             TouchesContactsOutlook(wCompte).Width = wFicheContact.Width
-            ' The tap area uses the height FicheOutlook returns in wPlus, not the bitmap height.
-            TouchesContactsOutlook(wCompte).Height = wPlus
+            ' The tap area uses the height FicheOutlook returns in wHauteur, not the bitmap height.
+            TouchesContactsOutlook(wCompte).Height = wHauteur
             TouchesContactsOutlook(wCompte).Id = wValContact.IdOutlook
             wRecDestination.X = wPosX
             wRecDestination.Y = wPosY
             wRecDestination.Width = wFicheContact.Width
             wRecDestination.Height = wFicheContact.Height
             wGraphic.DrawImage(wFicheContact, wRecDestination, 0, 0, wFicheContact.Width, wFicheContact.Height, GraphicsUnit.Pixel, wImageAttributes)
-            wPosY += (ImRouge.Height + wTouche)
+            wPosY += (ImRouge.Height + wPosCaseSupp)
             ' Starts a new column after ImagesHauteur cards: with 3 rows, height 70 and gap 14, Y
             ' runs 1, 85, 169, then 253 exceeds 252.
-            If wPosY > ((ImagesHauteur * ImRouge.Height) + (ImagesHauteur * wTouche)) Then
+            If wPosY > ((ImagesHauteur * ImRouge.Height) + (ImagesHauteur * wPosCaseSupp)) Then
                 wPosY = 1
-                wPosX += (ImRouge.Width + wTouche)
+                wPosX += (ImRouge.Width + wPosCaseSupp)
             End If
         Next
 

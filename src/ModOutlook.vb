@@ -80,7 +80,7 @@ Module ModOutlook
         Dim OlApp As New Application
         Dim Contact As Contact
         Dim LesContacts As ItemCollection
-        Dim Oid As ModOutlook.ContactOutlook
+        Dim ContactTrouve As ModOutlook.ContactOutlook
 
         Curseur(True)
 
@@ -95,22 +95,22 @@ Module ModOutlook
             ' Items are 1-based, and only the first match is used.
             Contact = LesContacts.Item(1)
             ' FirstName, LastName and CompanyName are not copied from the contact.
-            Oid.FileAs = Contact.FileAs
-            Oid.MobileTelephoneNumber = Contact.MobileTelephoneNumber
-            Oid.HomeTelephoneNumber = Contact.HomeTelephoneNumber
-            Oid.Home2TelephoneNumber = Contact.Home2TelephoneNumber
-            Oid.CarTelephoneNumber = Contact.CarTelephoneNumber
-            Oid.RadioTelephoneNumber = Contact.RadioTelephoneNumber
-            Oid.BusinessTelephoneNumber = Contact.BusinessTelephoneNumber
-            Oid.Business2TelephoneNumber = Contact.Business2TelephoneNumber
-            Oid.AssistantTelephoneNumber = Contact.AssistantTelephoneNumber
-            Oid.IdOutlook = Contact.Oid
+            ContactTrouve.FileAs = Contact.FileAs
+            ContactTrouve.MobileTelephoneNumber = Contact.MobileTelephoneNumber
+            ContactTrouve.HomeTelephoneNumber = Contact.HomeTelephoneNumber
+            ContactTrouve.Home2TelephoneNumber = Contact.Home2TelephoneNumber
+            ContactTrouve.CarTelephoneNumber = Contact.CarTelephoneNumber
+            ContactTrouve.RadioTelephoneNumber = Contact.RadioTelephoneNumber
+            ContactTrouve.BusinessTelephoneNumber = Contact.BusinessTelephoneNumber
+            ContactTrouve.Business2TelephoneNumber = Contact.Business2TelephoneNumber
+            ContactTrouve.AssistantTelephoneNumber = Contact.AssistantTelephoneNumber
+            ContactTrouve.IdOutlook = Contact.Oid
         End If
         OlApp.Logoff()
         DoEvents()
 
         Curseur(False)
 
-        RetrouveContactOutlookFiltre = Oid
+        RetrouveContactOutlookFiltre = ContactTrouve
     End Function
 End Module

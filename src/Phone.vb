@@ -72,18 +72,18 @@ Public Class Phone
         'The string buffer must have a terminting null character
 
         PhoneNumber = PhoneNumber.Insert(PhoneNumber.Length, vbNullChar)
-        Dim PhoneByteArray() As Char
-        PhoneByteArray = PhoneNumber.ToCharArray()
+        Dim PhoneCharArray() As Char
+        PhoneCharArray = PhoneNumber.ToCharArray()
 
         'Fill the PhoneMakeCallInfo struct
         pmcf.cbSize = System.Runtime.InteropServices.Marshal.SizeOf(pmcf)
 
 
         'Setup unmanaged a pointer, two bytes a character
-        PhoneNumberPTR = Marshal.AllocHLocal(PhoneByteArray.Length * 2)
+        PhoneNumberPTR = Marshal.AllocHLocal(PhoneCharArray.Length * 2)
 
         'No need to pass this as a byval because we are doing a COPY
-        System.Runtime.InteropServices.Marshal.Copy(PhoneByteArray, 0, PhoneNumberPTR, PhoneByteArray.Length) 'Marshall the data
+        System.Runtime.InteropServices.Marshal.Copy(PhoneCharArray, 0, PhoneNumberPTR, PhoneCharArray.Length) 'Marshall the data
         ' Only the destination is filled in. The application name, called party and comment stay
         ' IntPtr.Zero.
         pmcf.pszDestAddress = PhoneNumberPTR

@@ -6,7 +6,7 @@ Public Class Comm
 
 #Region "Local variables"
    Private mintHandle As Integer
-   Private mintPort As String
+   Private mstrPort As String
    Private mbytParity As Byte
    Private mbytDataBits As Byte
    Private mbytStopBits As Byte
@@ -166,7 +166,7 @@ Public Class Comm
       Dim lRetVal As Integer
       Dim hFile As Integer
       Dim hComm As Integer
-      Dim COMMPROP As Comm.DCB
+      Dim PortDCB As Comm.DCB
       Dim CTOUT As COMMTIMEOUTS
 
       hComm = -1
@@ -187,8 +187,8 @@ Public Class Comm
          lRetVal = PurgeComm(hFile, PURGE_TXCLEAR Or PURGE_RXCLEAR)
 
          'Get DCB
-         COMMPROP.DCBlength = System.Runtime.InteropServices.Marshal.SizeOf(COMMPROP)
-         lRetVal = GetCommState(hFile, COMMPROP)
+         PortDCB.DCBlength = System.Runtime.InteropServices.Marshal.SizeOf(PortDCB)
+         lRetVal = GetCommState(hFile, PortDCB)
 
          'DCB Structure properties, bit 0 up, the 17 spare high bits kept:
          'fBinary 1 (must be set to 1), fParity 1 (enable parity checking), fOutxCtsFlow 0 (CTS
@@ -196,15 +196,15 @@ Public Class Comm
          'control), fDsrSensitivity 0, fTXContinueOnXoff 1, fOutX 0 and fInX 0 (XON/XOFF flow
          'control), fErrorChar 0, fNull 0, fRtsControl 1 (2 bits, set handshaking to RTS
          'enabled), fAbortOnError 0
-         COMMPROP.fBitFields = (COMMPROP.fBitFields And &HFFFF8000) Or &H1 Or &H2 Or &H10 Or &H80 Or &H1000
-         COMMPROP.StopBits = Me.StopBits - 1 'set number of stop bits: 0, 1, 2 for 1, 1.5, 2
-         COMMPROP.ByteSize = Me.DataBits 'set databits, as a count
-         COMMPROP.Parity = parity   'set parity bit
-         COMMPROP.BaudRate = baudrate 'set baudrate
-         COMMPROP.XonChar = Chr(1)  'set XON character
+         PortDCB.fBitFields = (PortDCB.fBitFields And &HFFFF8000) Or &H1 Or &H2 Or &H10 Or &H80 Or &H1000
+         PortDCB.StopBits = Me.StopBits - 1 'set number of stop bits: 0, 1, 2 for 1, 1.5, 2
+         PortDCB.ByteSize = Me.DataBits 'set databits, as a count
+         PortDCB.Parity = parity   'set parity bit
+         PortDCB.BaudRate = baudrate 'set baudrate
+         PortDCB.XonChar = Chr(1)  'set XON character
 
          'Set commport parameters
-         lRetVal = SetCommState(hFile, COMMPROP)
+         lRetVal = SetCommState(hFile, PortDCB)
          ' SetupComm takes the input queue size first, so rx comes before tx.
          lRetVal = SetupComm(hFile, rxbuffersize, txbuffersize)
 
@@ -275,12 +275,12 @@ Public Class Comm
    ''' </summary>
    Public Property CommPort() As String
       Get
-         CommPort = CStr(mintPort)
+         CommPort = CStr(mstrPort)
       End Get
       Set(ByVal Value As String)
          mintHandle = Close(mintHandle)
-         mintPort = Value
-         mintHandle = CreateFile(mintPort, GENERIC_READ Or GENERIC_WRITE, 0, 0, OPEN_EXISTING, 0, 0)
+         mstrPort = Value
+         mintHandle = CreateFile(mstrPort, GENERIC_READ Or GENERIC_WRITE, 0, 0, OPEN_EXISTING, 0, 0)
          If mintHandle = INVALID_HANDLE_VALUE Then
             Throw New System.Exception("Port is already in use.")
          Else
@@ -391,7 +391,7 @@ Public Class Comm
       End Get
       Set(ByVal Value As Boolean)
          If Value = True Then
-            mintHandle = Open(mintPort, mintBaudRate, mbytParity, _
+            mintHandle = Open(mstrPort, mintBaudRate, mbytParity, _
                               mbytDataBits, mbytStopBits, _
                               mintTXBufferSize, mintRXBufferSize, _
                               mintTimeout)
@@ -463,7 +463,7 @@ Public Class Comm
          lRetVal = ReadFile(mintHandle, mbytRxBuffer, number, dwBytesRead, ovl)
          If lRetVal = 0 Then
             mintHandle = Close(mintHandle)
-            Throw New System.Exception("Error reading COM:" & mintPort)
+            Throw New System.Exception("Error reading COM:" & mstrPort)
          Else
             Return enc.GetString(mbytRxBuffer, 0, dwBytesRead)
          End If
@@ -472,7 +472,7 @@ Public Class Comm
 
    Public Sub New()
       mintHandle = -1   '-1 indicates that port is closed
-      mintPort = "COM1"
+      mstrPort = "COM1"
       mbytParity = NOPARITY
       mbytDataBits = DATABITS_8
       mbytStopBits = STOPBITS_10
@@ -494,7 +494,7 @@ Public Class Comm
                   ByVal stopbits As Integer)
 
       mintHandle = -1   '-1 indicates that port is closed
-      mintPort = "COM1"
+      mstrPort = "COM1"
       mbytParity = NOPARITY
       mbytDataBits = DATABITS_8
       mbytStopBits = STOPBITS_10
@@ -503,7 +503,7 @@ Public Class Comm
       mintRXBufferSize = 512
       mintTimeout = 100
 
-      mintPort = port
+      mstrPort = port
       mintBaudRate = baudrate
       Select Case parity
          Case "E"
