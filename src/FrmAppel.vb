@@ -127,10 +127,8 @@ Public Class FrmAppel
         Dim X, Y As Integer
         Dim attr As New System.Drawing.Imaging.ImageAttributes
         Dim ImageRectangle As Rectangle
-        Dim HauteurForm, LargeurForm, Emplacement As Integer
+        Dim HauteurForm, LargeurForm As Integer
         Dim VignetteAppel As Bitmap
-        Emplacement = (((PosGridY - (ImagesHauteur * ImRouge.Height)) / ImagesHauteur) + 1)
-        Y = Emplacement
         attr.SetColorKey(Color.Red, Color.Red)
         ' The furthest keys end at X 150 + 66 = 216 and Y 160 + 45 = 205, inside 225 by 215.
         HauteurForm = 215
@@ -296,7 +294,6 @@ Public Class FrmAppel
     ''' closes the card.
     ''' </summary>
     Private Sub Telephone(ByVal LeNum As String)
-        Dim MonAppel As New Phone
         Phone.MakeCall(FiltreNum(LeNum))
         ModOutlook.LesContactOutlook = New ModOutlook.ContactOutlook(0) {}
         Me.Close()

@@ -28,8 +28,6 @@ Public Class FrmMain
     End Sub
 
     Private Sub FrmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim wGraphicsForm As Graphics
-
         DebutAppli()
         ' Resize can run Init before Load; until Charger is set, Init only calls SE().
         Charger = True
@@ -38,8 +36,6 @@ Public Class FrmMain
     End Sub
 
     Private Sub Init()
-
-        Dim IdContact As Integer
 
         SE()
         If Charger Then

@@ -44,8 +44,6 @@ Public Class FrmOutlook
 
     Private Sub Init()
 
-        Dim IdContact As Integer
-
         SE()
         If Charger Then
 
@@ -118,11 +116,9 @@ Public Class FrmOutlook
         Dim wCompte As Integer
         Dim wImageTemp, wPapierTemp As Bitmap
         Dim wGraphicTemp As Graphics
-        Dim wRect As Rectangle
         Dim wPos As Integer
-        Dim wPosX, wPosY As Integer
+        Dim wPosX As Integer
         Dim wForm As FrmAppel
-        Dim wCompte2 As Integer
 
         If e.Button = Windows.Forms.MouseButtons.Left Then
             If e.Y > PosGridY Then
@@ -229,9 +225,7 @@ Public Class FrmOutlook
         Dim wContact As PocketOutlook.Contact
         Dim wValContact As ContactOutlook
         Dim wFicheContact As Bitmap
-        Dim i As Long
         Dim wGraphic As Graphics
-        Dim wCompte2 As Integer
         Dim wPosY As Integer
         Dim wPosCaseSupp As Integer
         Dim wImageAttributes As ImageAttributes

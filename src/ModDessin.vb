@@ -110,12 +110,11 @@ Module ModDessin
         Dim ImRegler As Bitmap
         Dim ImSource As Bitmap
         Dim GrImage As Graphics
-        Dim RectSrc, RectDest As Rectangle
+        Dim RectDest As Rectangle
         Dim ImAttr As ImageAttributes
         Dim LigneRouge As Pen
 
         If Image = "*" Then
-            Image = "*"
             ImSource = New Bitmap(ImInconnu)
         Else
             If File.Exists(Image) Then
@@ -194,8 +193,7 @@ Module ModDessin
         LaPolice = New Font("Microsoft Sans Serif", 10, FontStyle.Bold)
         CouleurGris = New SolidBrush(Color.DarkGray)
         CouleurNoir = New SolidBrush(Color.Black)
-        Dim value As String = Titre
-        Dim sz As SizeF = GrEtiquette.MeasureString(value, LaPolice)
+        Dim sz As SizeF = GrEtiquette.MeasureString(Titre, LaPolice)
         Dim PosX, PosY As Integer
         ' Text too wide to center starts at x = 3 and is cut off at the right edge.
         If sz.Width + 5 > ImEtiquette.Width Then
@@ -205,9 +203,9 @@ Module ModDessin
         End If
         PosY = (ModDessin.ImEtiquette.Height / 2) - (sz.Height / 2)
         'Ombre
-        GrEtiquette.DrawString(value, LaPolice, CouleurGris, PosX, PosY)
+        GrEtiquette.DrawString(Titre, LaPolice, CouleurGris, PosX, PosY)
         'Ecriture
-        GrEtiquette.DrawString(value, LaPolice, CouleurNoir, PosX - 1, PosY - 1)
+        GrEtiquette.DrawString(Titre, LaPolice, CouleurNoir, PosX - 1, PosY - 1)
         'Libération
         GrEtiquette.Dispose()
         CreationEtiquette = ImEtiquette
@@ -251,7 +249,6 @@ Module ModDessin
         Dim LaPolice As Font
         Dim PosX, PosY As Integer
         Dim sz As SizeF
-        Dim Value As String
         Dim CouleurNoir, CouleurGris As SolidBrush
 
         'Construction du support de l'étiquette
@@ -264,8 +261,7 @@ Module ModDessin
         If Titre <> "" Then
             'Ecriture
             LaPolice = New Font("Microsoft Sans Serif", 10, FontStyle.Bold)
-            Value = Titre
-            sz = GrEtiquette.MeasureString(Value, LaPolice)
+            sz = GrEtiquette.MeasureString(Titre, LaPolice)
             If sz.Width + 5 > ImEtiquette.Width Then
                 PosX = 3
             Else
@@ -274,10 +270,10 @@ Module ModDessin
             PosY = (Image.Height / 2) - (sz.Height / 2)
             'Ombre
             CouleurGris = New SolidBrush(Color.DarkGray)
-            GrEtiquette.DrawString(Value, LaPolice, CouleurGris, PosX, PosY) 'Ombre
+            GrEtiquette.DrawString(Titre, LaPolice, CouleurGris, PosX, PosY) 'Ombre
             'Ecriture
             CouleurNoir = New SolidBrush(Color.Black)
-            GrEtiquette.DrawString(Value, LaPolice, CouleurNoir, PosX - 1, PosY - 1) 'texte
+            GrEtiquette.DrawString(Titre, LaPolice, CouleurNoir, PosX - 1, PosY - 1) 'texte
         End If
         'Libération
         GrEtiquette.Dispose()
@@ -416,8 +412,8 @@ Module ModDessin
     ''' </summary>
     Public Function CreationGridOutlook(ByVal LaForme As Form) As Image
         Dim LBoucle, PosX As Integer
-        Dim GrGrid, GrTouches As Graphics
-        Dim ImGrid, ImTouches As Bitmap
+        Dim GrGrid As Graphics
+        Dim ImGrid As Bitmap
         Dim LaPolice As New Font("Microsoft Sans Serif", 10, FontStyle.Bold)
         Dim CouleurNoir As New SolidBrush(Color.Black)
         Dim Lettre As String

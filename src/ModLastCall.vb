@@ -56,9 +56,6 @@ Module ModLastCall
     ''' 60 = 600.
     ''' </summary>
     Public Function CreationImageLast() As Image
-        Dim TextFont As New Font("Microsoft Sans Serif", 10, FontStyle.Bold)
-        Dim TextBrush As New SolidBrush(Color.Black)
-
         Dim I As Long
         Dim L As Integer = LeLog.Count
         If L > LaConfig.NbLastCall Then L = LaConfig.NbLastCall

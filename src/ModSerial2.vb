@@ -211,13 +211,11 @@ Module ModSerial2
     End Function
 
     Public Sub AppelNum(ByVal LeNum As String)
-        Dim Res As Boolean
-
         Curseur(True)
         If ConnectionToGSM() Then
             LeNum = FiltreNum(LeNum)
             ' The trailing ";" makes ATD place a voice call rather than a data call.
-            Res = EcritBuffer("ATD" & LeNum & ";" & vbCr)
+            EcritBuffer("ATD" & LeNum & ";" & vbCr)
             DoEvents()
         End If
         DeConnection()

@@ -95,7 +95,7 @@ Public Class Phone
         End If
 
         ' The result is not inspected, so the outcome of the call never reaches the caller.
-        Dim result As IntPtr = PhoneMakeCall(pmcf)
+        PhoneMakeCall(pmcf)
         Marshal.FreeHLocal(PhoneNumberPTR)
     End Sub
 

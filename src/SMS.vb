@@ -104,9 +104,6 @@ Public Class SMS
         Dim MessagePTR As IntPtr
         Dim PhoneAddressPTR As IntPtr
         Dim mySD() As Byte
-        Dim SMSID As Long
-        Dim Status As IntPtr = IntPtr.Zero
-        Dim myPhoneAddress As PhoneAddress
         Dim bAddressType() As Byte
         Dim bAddressBuffer() As Byte
         Dim ByteArray() As Byte

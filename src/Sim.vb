@@ -66,14 +66,11 @@ Public Class Sim
     ''' non-zero result from SmsGetPhoneNumber, or a failing call, throws.
     ''' </summary>
     Public Shared Function GetPhoneNumber() As PhoneAddress
-        Dim mByte(515) As Byte
-        Dim bBuff() As Byte
+        Dim bBuff(515) As Byte
         Dim PhoneNumber As New PhoneAddress
         Dim PhoneNumberPTR As IntPtr
         Dim AddressPTR As IntPtr
         Dim returnVal As IntPtr = IntPtr.Zero
-
-        bBuff = mByte
 
         'Setup unmanaged a pointer
         PhoneNumberPTR = Marshal.AllocHLocal(bBuff.Length)
@@ -136,7 +133,7 @@ Public Class Sim
         'Get the database record information
         Dim Lint As Long
         SimData = Nothing
-        SimData.cbSize = Marshal.AllocHLocal(System.Runtime.InteropServices.Marshal.SizeOf(CType(Lint, Long)))
+        SimData.cbSize = Marshal.AllocHLocal(System.Runtime.InteropServices.Marshal.SizeOf(Lint))
         ' Overwrites the value set on the previous line with the marshalled size of SimRecord,
         ' which is five IntPtr fields.
         SimData.cbSize = System.Runtime.InteropServices.Marshal.SizeOf(SimData)

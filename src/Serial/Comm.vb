@@ -264,7 +264,7 @@ Public Class Comm
 
    Public ReadOnly Property CommID() As Integer
       Get
-         CommID = CInt(mintHandle)
+         CommID = mintHandle
       End Get
    End Property
 
@@ -275,7 +275,7 @@ Public Class Comm
    ''' </summary>
    Public Property CommPort() As String
       Get
-         CommPort = CStr(mstrPort)
+         CommPort = mstrPort
       End Get
       Set(ByVal Value As String)
          mintHandle = Close(mintHandle)
@@ -320,7 +320,7 @@ Public Class Comm
 
    Public Property InputLen() As Integer
       Get
-         InputLen = CInt(mintRXBufferSize)
+         InputLen = mintRXBufferSize
       End Get
       Set(ByVal Value As Integer)
          mintRXBufferSize = Value
@@ -329,7 +329,7 @@ Public Class Comm
 
    Public Property OutputLen() As Integer
       Get
-         OutputLen = CInt(mintTXBufferSize)
+         OutputLen = mintTXBufferSize
       End Get
       Set(ByVal Value As Integer)
          mintTXBufferSize = Value
@@ -431,7 +431,7 @@ Public Class Comm
 
    Public Property Timeout() As Integer
       Get
-         Timeout = CInt(mintTimeout)
+         Timeout = mintTimeout
       End Get
       Set(ByVal Value As Integer)
          mintTimeout = Value
