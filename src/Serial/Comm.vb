@@ -169,11 +169,11 @@ Public Class Comm
       Dim PortDCB As Comm.DCB
       Dim CTOUT As COMMTIMEOUTS
 
-      hComm = -1
-      If (hComm = -1) Then
+      hComm = INVALID_HANDLE_VALUE
+      If (hComm = INVALID_HANDLE_VALUE) Then
          mintHandle = Close(mintHandle)
       Else
-         Return -1
+         Return INVALID_HANDLE_VALUE
       End If
       ' Lets pending UI messages run before and after the blocking open.
       Application.DoEvents()
@@ -181,7 +181,7 @@ Public Class Comm
       hFile = CreateFile(port, GENERIC_READ Or GENERIC_WRITE, 0, 0, OPEN_EXISTING, 0, 0)
       Application.DoEvents()
 
-      If hFile <> -1 Then
+      If hFile <> INVALID_HANDLE_VALUE Then
 
          'Purge Serial Port
          lRetVal = PurgeComm(hFile, PURGE_TXCLEAR Or PURGE_RXCLEAR)
@@ -217,7 +217,7 @@ Public Class Comm
          lRetVal = SetCommTimeouts(hFile, CTOUT)
 
       Else
-         hFile = -1
+         hFile = INVALID_HANDLE_VALUE
       End If
       Open = hFile
 
@@ -228,7 +228,7 @@ Public Class Comm
    ''' Passing -1 does nothing.
    ''' </summary>
    Private Function Close(ByVal handle As Integer) As Integer
-      If handle <> -1 Then
+      If handle <> INVALID_HANDLE_VALUE Then
          Dim retval As Integer
          retval = CloseHandle(handle)
          If retval < 0 Then
@@ -236,7 +236,7 @@ Public Class Comm
          End If
       End If
 
-      Close = -1
+      Close = INVALID_HANDLE_VALUE
    End Function
 #End Region
 
@@ -456,7 +456,7 @@ Public Class Comm
          number = mintRXBufferSize
       End If
 
-      If mintHandle <> -1 Then
+      If mintHandle <> INVALID_HANDLE_VALUE Then
          ' The buffer is resized on every call to exactly the requested byte count.
          ReDim mbytRxBuffer(number - 1)
          ovl = New OVERLAPPED
@@ -471,7 +471,7 @@ Public Class Comm
    End Function
 
    Public Sub New()
-      mintHandle = -1   '-1 indicates that port is closed
+      mintHandle = INVALID_HANDLE_VALUE   '-1 indicates that port is closed
       mstrPort = "COM1"
       mbytParity = NOPARITY
       mbytDataBits = DATABITS_8
@@ -493,7 +493,7 @@ Public Class Comm
                   ByVal databits As Integer, _
                   ByVal stopbits As Integer)
 
-      mintHandle = -1   '-1 indicates that port is closed
+      mintHandle = INVALID_HANDLE_VALUE   '-1 indicates that port is closed
       mstrPort = "COM1"
       mbytParity = NOPARITY
       mbytDataBits = DATABITS_8
@@ -551,7 +551,7 @@ Public Class Comm
       dwBytesWritten = 0
       Dim enc As New System.Text.ASCIIEncoding()
 
-      If mintHandle <> -1 Then
+      If mintHandle <> INVALID_HANDLE_VALUE Then
          ' GetBytes returns a new array that replaces the one sized here.
          ReDim mbytTxBuffer(Value.Length - 1)
          mbytTxBuffer = enc.GetBytes(Value)
