@@ -1,7 +1,7 @@
 Imports System.Text
 
 ''' <summary>
-''' Jobs 11 and 12: the last calls screen and the dial route.
+''' The last calls screen and the dial route.
 ''' </summary>
 Public Class AppelsTests
 

@@ -1,7 +1,7 @@
 Imports System.IO
 
 ''' <summary>
-''' Jobs 1, 2, 3, 5 and 9: the favourites board.
+''' The favourites board.
 ''' </summary>
 Public Class DemarrageTests
 

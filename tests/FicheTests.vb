@@ -1,7 +1,7 @@
 Imports System.IO
 
 ''' <summary>
-''' Jobs 4 and 6: the call card and the editor.
+''' The call card and the editor.
 ''' </summary>
 Public Class FicheTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 7 and 8: the contacts browser and adding a favourite from it.
+''' The contacts browser and adding a favourite from it.
 ''' </summary>
 Public Class OutlookTests
 

@@ -2,7 +2,7 @@ Imports System.IO
 Imports Microsoft.Win32
 
 ''' <summary>
-''' Job 10: the settings screen, on ports laid in the registry as a device has them.
+''' The settings screen, on ports laid in the registry as a device has them.
 ''' </summary>
 Public Class ReglagesTests
     Implements IDisposable

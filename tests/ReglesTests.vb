@@ -1,7 +1,7 @@
 Imports PECaller.Serial
 
 ''' <summary>
-''' The rules the jobs rest on: favourites by id, number filtering and the serial port's settings.
+''' The rules the screens rest on: favourites by id, number filtering and the serial port's settings.
 ''' </summary>
 Public Class ReglesTests
 
